@@ -49,8 +49,12 @@ Namespace System.IO.Filesystem.Ntfs
                 Return
             End Try
             For Each entry In entries
-                nodes.Add(New Node(entry))
-                If TypeOf entry Is DirectoryInfo AndAlso (entry.Attributes And FileAttributes.ReparsePoint) = 0 Then AddNodes(entry, nodes)
+                ' An entry gone since its folder was listed, such as a process's under /proc, is skipped.
+                Try
+                    nodes.Add(New Node(entry))
+                    If TypeOf entry Is DirectoryInfo AndAlso (entry.Attributes And FileAttributes.ReparsePoint) = 0 Then AddNodes(entry, nodes)
+                Catch ex As IOException
+                End Try
             Next
         End Sub
         Private Class Node
