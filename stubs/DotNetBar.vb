@@ -17,14 +17,15 @@ Namespace DevComponents.AdvTree
             Dim rowHeight = Font.Height + 4
             Dim columns = If(rows.Count = 0, 0, rows.Max(Function(n) n.Cells.Count))
             Dim widths = Enumerable.Range(0, columns).Select(Function(c) rows.Where(Function(n) n.Cells.Count > c).Max(Function(n) CInt(e.Graphics.MeasureString(n.Cells(c).Text, Font).Width) + 12)).ToList
-            AutoScrollMinSize = New Size(widths.Sum, rows.Count * rowHeight)
+            Dim rowWidth = widths.Sum
+            AutoScrollMinSize = New Size(rowWidth, rows.Count * rowHeight)
             e.Graphics.TranslateTransform(AutoScrollPosition.X, AutoScrollPosition.Y)
             Using textBrush As New SolidBrush(ForeColor)
                 For r = 0 To rows.Count - 1
                     Dim y = r * rowHeight
                     If rows(r).Style IsNot Nothing Then
                         Using backBrush As New SolidBrush(rows(r).Style.BackColor)
-                            e.Graphics.FillRectangle(backBrush, 0, y, Math.Max(widths.Sum, ClientSize.Width), rowHeight)
+                            e.Graphics.FillRectangle(backBrush, 0, y, Math.Max(rowWidth, ClientSize.Width), rowHeight)
                         End Using
                     End If
                     Dim x = 0
