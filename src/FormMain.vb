@@ -65,9 +65,9 @@ Public Class FormMain
                     SkipFolders:=If(opt.SkipFolders, New List(Of String)).Concat(listProtectedFolders).ToList,
                     SizeGreaterEqualByte:=greaterEqual, SizeLessEqualByte:=lessEqual, TipLabelName:=LabelTip).Select(Function(n) n.FullName)
             Else
-                ' GetFiles takes wildcards such as "*.png", and the skip entries must be lower case.
+                ' The skip entries must be lower case.
                 found = GetAllFilesByScaningDirectory(folder, opt.IgnoreSystemFile, opt.IgnoreHiddenFile, opt.IgnoreReadOnlyFile,
-                    opt.IncludedFileExts?.ConvertAll(Function(x) "*" & x), opt.ExcludedFileExts, opt.SkipFolders?.ConvertAll(Function(x) x.ToLower), greaterEqual, lessEqual)
+                    opt.IncludedFileExts, opt.ExcludedFileExts, opt.SkipFolders?.ConvertAll(Function(x) x.ToLower), greaterEqual, lessEqual)
             End If
             For Each f In found.Select(Function(n) New FileInfo(n))
                 files.Add(New DupFileInfo(f.Name, f.FullName, f.Extension, f.Length, f.CreationTime.ToString, GetMD5Checksum(f.FullName)))

@@ -32,10 +32,9 @@ Module Module1
     Public Function GetMD5Checksum(ByVal filePath As String) As String
         Try
             Dim md5Hasher As New System.Security.Cryptography.MD5CryptoServiceProvider
-            Dim fileStream As FileStream
-            fileStream = New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.Read, 8192)
-            md5Hasher.ComputeHash(fileStream)
-            fileStream.Close()
+            Using fileStream As New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.Read, 8192)
+                md5Hasher.ComputeHash(fileStream)
+            End Using
             Dim hashData() As Byte = md5Hasher.Hash
 
             Dim objStringBuilder As New StringBuilder

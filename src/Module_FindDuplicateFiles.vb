@@ -51,9 +51,9 @@ Module Module_FindDuplicateFiles
 
         If ScannedDir.Length > 3 Then
             ' For a path longer than a drive root such as "C:\", keep only nodes whose lowered
-            ' full path contains the lowered folder path, and drop the folder's own node. A root
-            ' keeps the whole volume.
-            result = result.Where(Function(n) n.FullName.ToLower.Contains(ScannedDir.ToLower) And n.FullName.ToLower <> ScannedDir.ToLower).ToList
+            ' full path contains the lowered folder path and a separator, and drop the folder's own
+            ' node. A root keeps the whole volume.
+            result = result.Where(Function(n) n.FullName.ToLower.Contains(ScannedDir.ToLower.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar) And n.FullName.ToLower <> ScannedDir.ToLower).ToList
         End If
 
         ' IgnoreUnusual drops nodes whose attribute text contains a digit. An enum's ToString
@@ -104,7 +104,7 @@ Module Module_FindDuplicateFiles
             Try
                 '•••••• List all files in current folder 
                 If IncludedFileExts IsNot Nothing Then
-                    AllFiles.AddRange(FileIO.FileSystem.GetFiles(ScannedDir, FileIO.SearchOption.SearchTopLevelOnly, IncludedFileExts.ToArray))
+                    AllFiles.AddRange(FileIO.FileSystem.GetFiles(ScannedDir, FileIO.SearchOption.SearchTopLevelOnly, IncludedFileExts.ConvertAll(Function(n) "*" & n).ToArray))
                 Else
                     AllFiles.AddRange(FileIO.FileSystem.GetFiles(ScannedDir, FileIO.SearchOption.SearchTopLevelOnly))
                 End If

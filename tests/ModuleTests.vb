@@ -26,7 +26,7 @@ Public Class ModuleTests
         Try
             Assert.Equal({"a.txt", "b.txt"}, Names(GetAllFilesByScaningDirectory(root, IgnoreHidden:=True, IgnoreReadonly:=True,
                 ExcludedFileExts:=New List(Of String) From {".dat"}, SkipFolders:=New List(Of String) From {"skipme"})))
-            Assert.Equal({"a.txt", "b.txt", "d.txt"}, Names(GetAllFilesByScaningDirectory(root, IncludedFileExts:=New List(Of String) From {"*.txt"},
+            Assert.Equal({"a.txt", "b.txt", "d.txt"}, Names(GetAllFilesByScaningDirectory(root, IncludedFileExts:=New List(Of String) From {".txt"},
                 SizeGreaterEqualByte:=3, SizeLessEqualByte:=4)))
             Assert.Empty(GetAllFilesByScaningDirectory(Path.Combine(root, "missing")))
         Finally
@@ -36,13 +36,14 @@ Public Class ModuleTests
 
     <Fact>
     Public Sub VolumeScanKeepsTheNodesBelowTheFolderAndFiltersThem()
-        Write("a.txt", 3)
-        Write("big.txt", 5)
-        Write("c.dat", 3)
-        Write("sub.txt/b.txt", 3)
+        Write("in/a.txt", 3)
+        Write("in/big.txt", 5)
+        Write("in/c.dat", 3)
+        Write("in/sub.txt/b.txt", 3)
+        Write("in2/e.txt", 3)
         Try
-            Assert.Equal({"a.txt", "b.txt", "big.txt", "c.dat", "sub.txt"}, Names(GetAllItemsFromDirectoryByNTFS(root).Select(Function(n) n.FullName)))
-            Assert.Equal({"a.txt", "b.txt"}, Names(GetAllItemsFromDirectoryByNTFS(root, IgnoreDirectory:=True,
+            Assert.Equal({"a.txt", "b.txt", "big.txt", "c.dat", "e.txt", "in", "in2", "sub.txt"}, Names(GetAllItemsFromDirectoryByNTFS(root).Select(Function(n) n.FullName)))
+            Assert.Equal({"a.txt", "b.txt"}, Names(GetAllItemsFromDirectoryByNTFS(Path.Combine(root, "in"), IgnoreDirectory:=True,
                 IncludedFileExts:=New List(Of String) From {".TXT"}, SizeLessEqualByte:=3).Select(Function(n) n.FullName)))
         Finally
             Directory.Delete(root, True)
