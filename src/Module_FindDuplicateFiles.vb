@@ -168,25 +168,25 @@ Module Module_FindDuplicateFiles
         Return False
     End Function
     Public Sub PaintAdvTreeGroupBgColor(AdvTreeName As DevComponents.AdvTree.AdvTree)
-        Dim vl1 As IEnumerable(Of DevComponents.AdvTree.Node) = AdvTreeName.Nodes.Cast(Of DevComponents.AdvTree.Node).Where(Function(f) f.Visible)
+        Dim visibleNodes As IEnumerable(Of DevComponents.AdvTree.Node) = AdvTreeName.Nodes.Cast(Of DevComponents.AdvTree.Node).Where(Function(f) f.Visible)
         ' Rows are grouped by the text of cell 5. Groups take bk1 and bk2 in turn, in the order
         ' they first appear.
-        Dim vl2 As IEnumerable(Of System.Linq.IGrouping(Of String, DevComponents.AdvTree.Node)) = vl1.GroupBy(Function(n) n.Cells(5).Text)
-        Dim vh3 As IEnumerable(Of System.Linq.IGrouping(Of String, DevComponents.AdvTree.Node)) = vl2.Where(Function(n) n.Count > 0)
+        Dim groups As IEnumerable(Of System.Linq.IGrouping(Of String, DevComponents.AdvTree.Node)) = visibleNodes.GroupBy(Function(n) n.Cells(5).Text)
+        Dim nonEmptyGroups As IEnumerable(Of System.Linq.IGrouping(Of String, DevComponents.AdvTree.Node)) = groups.Where(Function(n) n.Count > 0)
 
         Dim groupIndex As Integer = 0
-        For Each vl_vh2 In vh3
+        For Each group In nonEmptyGroups
             Dim bkc As Color
             If IsEven(groupIndex) = False Then
                 bkc = bk1
             Else
                 bkc = bk2
             End If
-            For Each qq In vl_vh2
-                If qq.Visible = True Then
+            For Each node In group
+                If node.Visible = True Then
                     ' A row may have no style yet, so one is created before its colour is set.
-                    If qq.Style Is Nothing Then qq.Style = New DevComponents.DotNetBar.ElementStyle
-                    qq.Style.BackColor = bkc
+                    If node.Style Is Nothing Then node.Style = New DevComponents.DotNetBar.ElementStyle
+                    node.Style.BackColor = bkc
                 End If
             Next
             groupIndex += 1
