@@ -74,13 +74,13 @@ Public Class FormMain
             Next
         Next
 
-        Dim groupProps As Func(Of DupFileInfo, Object) = Function(d) New With {Key d._MD5, Key d._Size,
-            Key .Name = If(opt.NotCompareFileName, "", d._Name), Key .Time = If(opt.NotCompareFileDate, Nothing, CObj(d._CreationTime))}
+        Dim groupProps As Func(Of DupFileInfo, Object) = Function(d) New With {Key d.MD5, Key d.Size,
+            Key .Name = If(opt.NotCompareFileName, "", d.Name), Key .Time = If(opt.NotCompareFileDate, Nothing, CObj(d.CreationTime))}
         Dim repeated = GetAllRepeated(files, groupProps).ToList
         AdvTreeResult.Nodes.Clear()
         For Each d In repeated
             Dim node As New DevComponents.AdvTree.Node
-            For Each cellText In {d._Name, d._FullName, d._FileExt, GetFileSize(d._FullName), d._CreationTime.ToString, d._MD5}
+            For Each cellText In {d.Name, d.FullName, d.FileExt, GetFileSize(d.FullName), d.CreationTime.ToString, d.MD5}
                 node.Cells.Add(New DevComponents.AdvTree.Cell(cellText))
             Next
             AdvTreeResult.Nodes.Add(node)
@@ -88,6 +88,6 @@ Public Class FormMain
         PaintAdvTreeGroupBgColor(AdvTreeResult)
         AdvTreeResult.Invalidate()
         LabelTip.Text = String.Format("{0} duplicate files found, {1} GB in extra copies", repeated.Count,
-            ByteToGB(GetMoreThanOnceRepeated(files, groupProps).Sum(Function(d) d._Size)))
+            ByteToGB(GetMoreThanOnceRepeated(files, groupProps).Sum(Function(d) d.Size)))
     End Sub
 End Class

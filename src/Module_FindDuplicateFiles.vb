@@ -17,12 +17,12 @@ Module Module_FindDuplicateFiles
             _CreationTime = CDate(CreationTime)
             _MD5 = MD5
         End Sub
-        Public Property _Name As String
-        Public Property _FullName As String
-        Public Property _FileExt As String
-        Public Property _Size As Long
-        Public Property _CreationTime As Date
-        Public Property _MD5 As String
+        Public Property Name As String
+        Public Property FullName As String
+        Public Property FileExt As String
+        Public Property Size As Long
+        Public Property CreationTime As Date
+        Public Property MD5 As String
     End Class
     Public Function GetMoreThanOnceRepeated(Of T As Class)(extList As IEnumerable(Of T), groupProps As Func(Of T, Object)) As IEnumerable(Of T)
         ' Keeps every item after the first in each group. A group of 3 gives 2, and a single item

@@ -53,9 +53,9 @@ Public Class ModuleTests
     <Fact>
     Public Sub RepeatedKeepsGroupsOfTwoOrMore()
         Dim files = {"A", "B", "A", "A"}.Select(Function(md5, i) New DupFileInfo("f" & i, "f" & i, ".txt", 1, "2020-01-01", md5)).ToList
-        Dim groupProps As Func(Of DupFileInfo, Object) = Function(d) d._MD5
-        Assert.Equal({"f0", "f2", "f3"}, GetAllRepeated(files, groupProps).Select(Function(d) d._Name))
-        Assert.Equal({"f2", "f3"}, GetMoreThanOnceRepeated(files, groupProps).Select(Function(d) d._Name))
+        Dim groupProps As Func(Of DupFileInfo, Object) = Function(d) d.MD5
+        Assert.Equal({"f0", "f2", "f3"}, GetAllRepeated(files, groupProps).Select(Function(d) d.Name))
+        Assert.Equal({"f2", "f3"}, GetMoreThanOnceRepeated(files, groupProps).Select(Function(d) d.Name))
     End Sub
 
     <Fact>
