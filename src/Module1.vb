@@ -27,7 +27,7 @@ Module Module1
     End Function
     Public Function ByteToGB(ByVal lngByte As Long) As String
         ' Divides by 1024 three times, so 1610612736 bytes gives "1.5".
-        ByteToGB = Format(CDbl(lngByte / 1024 / 1024 / 1024), "###,###,##0.0").ToString
+        ByteToGB = Format(lngByte / 1024 / 1024 / 1024, "###,###,##0.0")
     End Function
     Public Function GetMD5Checksum(ByVal filePath As String) As String
         Try
